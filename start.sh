@@ -8,7 +8,7 @@ mkdir -p .run /tmp/terminalhrm-mail
 dotnet build src/TerminalHRM.vbproj -v q -nologo
 dotnet build stubs/SqlServer/SqlServer.vbproj -v q -nologo
 
-if ! mysqladmin ping --silent 2>/dev/null; then service mariadb start; fi
+if ! mysqladmin ping > /dev/null 2>&1; then service mariadb start; fi
 mysql -e "CREATE USER IF NOT EXISTS 'terminalhrm'@'localhost' IDENTIFIED BY 'terminalhrm';
           GRANT ALL ON terminalhrm.* TO 'terminalhrm'@'localhost';"
 

@@ -61,7 +61,7 @@ End Class
 
 Public Class IdentityHelper
     Public Shared Function GetUserConfirmationRedirectUrl(code As String, userId As String, request As HttpRequest) As String
-        Return New Uri(request.Url, "/Confirm.aspx?code=" & HttpUtility.UrlEncode(code) & "&userId=" & HttpUtility.UrlEncode(userId)).AbsoluteUri
+        Return New Uri(request.Url, VirtualPathUtility.ToAbsolute("~/Confirm.aspx") & "?code=" & HttpUtility.UrlEncode(code) & "&userId=" & HttpUtility.UrlEncode(userId)).AbsoluteUri
     End Function
 
     Public Shared Sub RedirectToReturnUrl(returnUrl As String, response As HttpResponse)

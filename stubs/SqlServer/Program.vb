@@ -99,7 +99,7 @@ Module Program
     End Sub
 
     ' Runs a batch, or the statement of an sp_executesql call with its named values, and answers
-    ' with its rows, every column as NVARCHAR, or with the error.
+    ' with its rows or with its error.
     Function Query(db As SqliteConnection, message As BinaryReader, rpc As Boolean) As Byte()
         Try
             Using command = db.CreateCommand()
@@ -121,28 +121,7 @@ Module Program
                 End If
                 command.CommandText = ToSqlite(command.CommandText)
                 Using reader = command.ExecuteReader()
-                    Return Tokens(Sub(w)
-                                      Dim rows = 0L
-                                      If reader.FieldCount > 0 Then
-                                          w.Write(CByte(&H81)) : w.Write(CUShort(reader.FieldCount)) ' COLMETADATA
-                                          For i = 0 To reader.FieldCount - 1
-                                              w.Write(0UI) : w.Write(CUShort(1)) : w.Write(CByte(&HE7)) : w.Write(CUShort(8000)) : w.Write(Collation)
-                                              BVarChar(w, reader.GetName(i))
-                                          Next
-                                          While reader.Read()
-                                              w.Write(CByte(&HD1)) ' ROW
-                                              For i = 0 To reader.FieldCount - 1
-                                                  If reader.IsDBNull(i) Then w.Write(UShort.MaxValue) : Continue For
-                                                  Dim text = Encoding.Unicode.GetBytes(Convert.ToString(reader.GetValue(i), CultureInfo.InvariantCulture))
-                                                  w.Write(CUShort(text.Length)) : w.Write(text)
-                                              Next
-                                              rows += 1
-                                          End While
-                                      Else
-                                          rows = reader.RecordsAffected
-                                      End If
-                                      Done(w, &H10, rows)
-                                  End Sub)
+                    Return Tokens(Sub(w) Rows(w, reader))
                 End Using
             End Using
         Catch ex As Exception
@@ -155,6 +134,29 @@ Module Program
                           End Sub)
         End Try
     End Function
+
+    ' A result: its columns, every one NVARCHAR, and its rows; or, with no columns, the rows changed.
+    Sub Rows(w As BinaryWriter, reader As SqliteDataReader)
+        Dim count = reader.RecordsAffected
+        If reader.FieldCount > 0 Then
+            count = 0
+            w.Write(CByte(&H81)) : w.Write(CUShort(reader.FieldCount)) ' COLMETADATA
+            For i = 0 To reader.FieldCount - 1
+                w.Write(0UI) : w.Write(CUShort(1)) : w.Write(CByte(&HE7)) : w.Write(CUShort(8000)) : w.Write(Collation)
+                BVarChar(w, reader.GetName(i))
+            Next
+            While reader.Read()
+                w.Write(CByte(&HD1)) ' ROW
+                For i = 0 To reader.FieldCount - 1
+                    If reader.IsDBNull(i) Then w.Write(UShort.MaxValue) : Continue For
+                    Dim text = Encoding.Unicode.GetBytes(Convert.ToString(reader.GetValue(i), CultureInfo.InvariantCulture))
+                    w.Write(CUShort(text.Length)) : w.Write(text)
+                Next
+                count += 1
+            End While
+        End If
+        Done(w, &H10, count)
+    End Sub
 
     ' A parameter value: NVARCHAR or NCHAR, in one piece or as PLP chunks (max), or NTEXT.
     Function ReadValue(r As BinaryReader) As Object
