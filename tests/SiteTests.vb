@@ -10,9 +10,8 @@ Public Class SiteTests
     Const Site As String = "http://localhost:8080/"
     Shared ReadOnly Client As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False})
 
-    ' Posts the register page's form back with the given fields.
-    Private Shared Function Post(ParamArray fields As String()) As HttpResponseMessage
-        Dim page = Client.GetStringAsync(Site & "Register.aspx").Result
+    ' Posts the register page's form, as the page was served, back with the given fields.
+    Private Shared Function Post(page As String, ParamArray fields As String()) As HttpResponseMessage
         Dim form = Regex.Matches(page, "type=""hidden"" name=""(\w+)"" id=""\w+"" value=""([^""]*)""").Cast(Of Match).ToDictionary(Function(m) m.Groups(1).Value, Function(m) m.Groups(2).Value)
         For i = 0 To fields.Length - 1 Step 2
             form(fields(i)) = fields(i + 1)
@@ -24,7 +23,7 @@ Public Class SiteTests
     Private Shared Function Register(email As String, password As String) As String
         Dim page = Client.GetStringAsync(Site & "Register.aspx").Result
         Dim button = Regex.Match(page, "name=""(\w+)"" value=""Register""").Groups(1).Value
-        Dim answer = Post(button, "Register", "Email", email, "Password", password, "ConfirmPassword", password).Content.ReadAsStringAsync().Result
+        Dim answer = Post(page, button, "Register", "Email", email, "Password", password, "ConfirmPassword", password).Content.ReadAsStringAsync().Result
         Return Regex.Match(answer, "<p>(.*?)</p>").Groups(1).Value
     End Function
 
@@ -64,8 +63,9 @@ Public Class SiteTests
 
     <Fact>
     Public Sub ChoosingGoogleRedirectsToItsSignIn()
-        Assert.Contains("<button type=""submit"" name=""provider"" value=""Google"">Google</button>", Client.GetStringAsync(Site & "Register.aspx").Result)
-        Dim answer = Post("provider", "Google")
+        Dim page = Client.GetStringAsync(Site & "Register.aspx").Result
+        Assert.Contains("<button type=""submit"" name=""provider"" value=""Google"">Google</button>", page)
+        Dim answer = Post(page, "provider", "Google")
         Assert.Equal(HttpStatusCode.Redirect, answer.StatusCode)
         Assert.StartsWith("https://accounts.google.com/", answer.Headers.Location.AbsoluteUri)
         Assert.Contains("redirect_uri=http%3A%2F%2Flocalhost%3A8080%2Fsignin-google", answer.Headers.Location.AbsoluteUri)
