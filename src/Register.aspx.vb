@@ -14,6 +14,7 @@ Partial Public Class Register
     ''' employee's ID and name, not the email.
     ''' </summary>
     Protected Sub CreateUser_Click(sender As Object, e As EventArgs)
+        Dim conn As SqlConnection = Nothing
         Try
             Dim Email1 = Email.Text
             Dim manager = Context.GetOwinContext().GetUserManager(Of ApplicationUserManager)()
@@ -21,7 +22,7 @@ Partial Public Class Register
 
             Dim connStr As String = ConfigurationManager.AppSettings.Get("ConnectionString")
 
-            Dim conn As New SqlConnection(connStr)
+            conn = New SqlConnection(connStr)
 
             ' empName joins the trimmed fields as "ID: First Last", so "7 ", "ann" and "lee" give
             ' "7: ann lee".
@@ -77,6 +78,8 @@ Partial Public Class Register
 
         Catch ex As Exception
             ErrorMessage.Text = Err.Description
+        Finally
+            If conn IsNot Nothing Then conn.Dispose()
         End Try
 
     End Sub
