@@ -16,7 +16,6 @@ Partial Public Class Register
     Protected Sub CreateUser_Click(sender As Object, e As EventArgs)
         Dim conn As SqlConnection = Nothing
         Try
-            Dim Email1 = Email.Text
             Dim manager = Context.GetOwinContext().GetUserManager(Of ApplicationUserManager)()
             Dim signInManager = Context.GetOwinContext().[Get](Of ApplicationSignInManager)()
 
@@ -28,8 +27,8 @@ Partial Public Class Register
             ' "7: ann lee".
             Dim empQuery As String = "SELECT empDetail.empID, empEmail, empName =  rtrim(empDetail.empID) + ': ' + rtrim(empFirstName) +  ' ' + rtrim(empLastName) FROM empDetail, empDirectory Where empDetail.empID = empDirectory.empID And empEmail = @emailAddr"
             Dim empCMD As New SqlCommand(empQuery)
-            Dim userid_param = New SqlParameter("@emailAddr", Email.Text)
-            empCMD.Parameters.Add(userid_param)
+            Dim emailAddr_param = New SqlParameter("@emailAddr", Email.Text)
+            empCMD.Parameters.Add(emailAddr_param)
 
             empCMD.Connection = conn
             conn.Open()
