@@ -12,7 +12,7 @@ Partial Public Class OpenAuthProviders
             Dim provider As String = Request.Form("provider")
 
             ' Only a posted provider value starts an external login. Other postbacks pass through.
-            If Not (provider Is Nothing) Then
+            If provider IsNot Nothing Then
                 ' Request a redirect to the external login provider
                 Dim redirectUrl = ResolveUrl(String.Format(CultureInfo.InvariantCulture, "~/Account/RegisterExternalLogin?{0}={1}&returnUrl={2}", "providerName", provider, Me.ReturnUrl))
                 Dim properties = New AuthenticationProperties With {.RedirectUri = redirectUrl}
